@@ -529,6 +529,18 @@ Public Class PCDInfo
 
     Public Function GetTheAlignmentFolderName(ByVal PP As PCDLRN.PartProgram) As String
         GetTheAlignmentFolderName = String.Empty
+
+        Try
+            With PCDSearchOptions
+                If .RecallAlignment_SearchesInCurrentDirectory AndAlso (.RecallAlignment_SearchesInCurrentDirectoryFirst OrElse Not .RecallAlignment_SearchesInUserDirectory) Then
+                    GetTheAlignmentFolderName = PP.Path
+                ElseIf .RecallAlignment_SearchesInUserDirectory Then
+                    GetTheAlignmentFolderName = PCDDocumentFilesFolder
+                End If
+            End With
+        Catch ex As Exception
+            GenericExeptionMessage(ex, "GetTheAlignmentFolderName")
+        End Try
     End Function
 
 
@@ -632,6 +644,10 @@ Public Class PCDInfo
                                 objDisplayName = rkPCDMISVersion.GetValue("DisplayName")
                                 If objDisplayName IsNot Nothing Then
                                     PCDDisplayName = objDisplayName.ToString
+                                End If
+                                Dim objDisplayVersion As Object = rkPCDMISVersion.GetValue("DisplayVersion")
+                                If objDisplayVersion IsNot Nothing Then
+                                    PCDDisplayVersion = objDisplayVersion.ToString
                                 End If
 
                                 ' A missing UninstallString makes ToString throw, which ends the
@@ -951,7 +967,7 @@ Public Class PCDInfo
                     .Maximum = sValidPCDInstallFolders.Count - 1
                     .Minimum = 1
                     .Value = 1
-                    .Step = 0
+                    .Step = 1
                     .Visible = True
                     .Parent.Refresh()
                 End With
@@ -1020,7 +1036,7 @@ Public Class PCDInfo
         GetTheFileVersion = Nothing
 
         Try
-            GetTheFileVersion = GetTheFolderName(Folder_LOCAL_APPDATA, PCDExecutable, PCDInfo.EnumFolder.CUSTOMIZEFOLDER)
+            GetTheFileVersion = System.Diagnostics.FileVersionInfo.GetVersionInfo(sExecutable).FileVersion
         Catch ex As Exception
             GenericExeptionMessage(ex, "GetTheFileVersion")
         End Try
