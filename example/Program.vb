@@ -20,7 +20,7 @@ Module Program
 
         Dim Versions As New System.Collections.ObjectModel.ObservableCollection(Of PCDInfo)
         Dim Scan As New PCDInfo(Versions)
-        Dim Paths As List(Of String) = New List(Of String)(Scan.AllInstalledValidPCDVersions(Versions))
+        Dim Paths As List(Of String) = Scan.AllInstalledValidPCDVersions(Versions)
         Console.WriteLine("Installed versions:")
         For Each Version As PCDInfo In Versions
             Console.WriteLine("  " & Version.PCDExecutable & " (" & Version.PCDDisplayName & ")")

@@ -5,8 +5,6 @@ Imports System.Reflection.Emit
 
 ''' <summary>Makes the installations that the tests describe, and catches the message boxes.</summary>
 Module Installation
-    Public Const Uninstall As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\"
-
     ''' <summary>A new folder holding a pcdlrn.exe of this file version; its path as Windows writes it.</summary>
     Function MakeExecutable(ByVal sVersion As String) As String
         Dim sFolder As String = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"))

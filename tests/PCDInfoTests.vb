@@ -52,10 +52,10 @@ Public Class PCDInfoTests
         Dim sChild As String = MakeExecutable("2012.1.0.512")
         Dim sChildKey As String = Guid.NewGuid().ToString("B")
         PCDLRN.Setup.Register(sChild, "PC-DMIS 2012 MR1", sChildKey)
-        PCDLRN.Setup.SetValue(HKLM, Uninstall & sChildKey, "ParentKeyName", "PC-DMIS")
+        PCDLRN.Setup.SetValue(HKLM, PCDLRN.Setup.UninstallKey & sChildKey, "ParentKeyName", "PC-DMIS")
         ' An entry with an InstallSource names its folder through the plugin's PluginsLocation.
         Dim sByInstallSource As String = MakeExecutable("2011.2.0.0")
-        Dim sKey As String = Uninstall & Guid.NewGuid().ToString("B")
+        Dim sKey As String = PCDLRN.Setup.UninstallKey & Guid.NewGuid().ToString("B")
         PCDLRN.Setup.SetValue(HKLM, sKey, "DisplayName", "PC-DMIS 2011 MR2")
         PCDLRN.Setup.SetValue(HKLM, sKey, "InstallSource", "C:\a\b\c\d\e\PC-DMIS-Versions\2011_MR2\Plugin\x64")
         PCDLRN.Setup.SetValue(HKLM, "SOFTWARE\WAI\PC-DMIS\2011 MR2\PLUGINS\Plugin\64-bit", "PluginsLocation", sByInstallSource.Replace("pcdlrn.exe", ""))

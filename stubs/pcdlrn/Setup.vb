@@ -2,6 +2,7 @@
 ' "pcdlrn.exe /regserver" writes just the registry entries that PCDInfo reads.
 Public Module Setup
     Public Const ClassGuid As String = "{6F1C2A90-3D5B-4E7A-9C21-5B8D0E4A7F13}"
+    Public Const UninstallKey As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\"
 
     Sub Main(ByVal args As String())
         If args.Length > 0 AndAlso args(0).ToLowerInvariant = "/regserver" Then
@@ -25,15 +26,15 @@ Public Module Setup
         Dim sFolder As String = sExe.Substring(0, sExe.LastIndexOf("\"c) + 1)
         Dim sClsid As String = "CLSID\" & ClassGuid & "\LocalServer32"
         If Environment.Is64BitOperatingSystem Then sClsid = "Wow6432Node\" & sClsid
-        Const Uninstall As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall"
+        Dim sEntry As String = UninstallKey & sProductCode
         Dim HKCR As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.ClassesRoot
         Dim HKLM As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
 
         SetValue(HKCR, "PCDLRN.Application\CLSID", "", ClassGuid)
         SetValue(HKCR, sClsid, "", """" & sExe & """")
-        SetValue(HKLM, Uninstall & "\" & sProductCode, "DisplayName", sDisplayName)
-        SetValue(HKLM, Uninstall & "\" & sProductCode, "DisplayVersion", Diagnostics.FileVersionInfo.GetVersionInfo(sExecutable).FileVersion)
-        SetValue(HKLM, Uninstall & "\" & sProductCode, "UninstallString", """" & sFolder & "setup.exe"" /x")
+        SetValue(HKLM, sEntry, "DisplayName", sDisplayName)
+        SetValue(HKLM, sEntry, "DisplayVersion", Diagnostics.FileVersionInfo.GetVersionInfo(sExecutable).FileVersion)
+        SetValue(HKLM, sEntry, "UninstallString", """" & sFolder & "setup.exe"" /x")
         HKLM.CreateSubKey("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall").Close()
     End Sub
 
