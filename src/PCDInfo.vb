@@ -236,9 +236,9 @@ Public Class PCDInfo
             _PCDDocumentFilesFolder = GetTheFolderName(Folder_COMMON_DOCUMENTS, PCDExecutable, PCDInfo.EnumFolder.DEFAULTFOLDERPROBESALIGNMENTPP)
             Trace.WriteLine("Me.PCDDocumentFilesFolder - " & PCDDocumentFilesFolder)
 
-            ' While scanning, this call writes PCDRegistrySubkey, PCDDisplayName and
-            ' PCDDisplayVersion. The assignment then replaces the display name with the result,
-            ' which is String.Empty when no entry matches.
+            ' While scanning, this call writes PCDDisplayName, and PCDRegistrySubkey and
+            ' PCDDisplayVersion from the entry that matches. The assignment then replaces the
+            ' display name with the result, which is String.Empty when no entry matches.
             _PCDDisplayName = GetPCDDisplayNameFromRegistry()
             Trace.WriteLine("Me.PCDDisplayName - " & PCDDisplayName)
 
@@ -246,8 +246,8 @@ Public Class PCDInfo
             Trace.WriteLine("Me.PCDRunsOn64BitOS: " & PCDRunsOn64BitOS)
 
             ' This must stay after GetPCDDisplayNameFromRegistry. GetSearchOptions builds its
-            ' registry path from PCDRegistrySubkey, and that scan may already have overwritten the
-            ' value GetTheRegistryString set, so it reads whatever the scan left there.
+            ' registry path from PCDRegistrySubkey, which the matching entry's install source may
+            ' have set in place of the value GetTheRegistryString set.
             _PCDSearchOptions = GetSearchOptions()
 
             Trace.WriteLine("GetAllInfoAboutThisPCDVersion Exit")
@@ -547,8 +547,8 @@ Public Class PCDInfo
     ''' <summary>
     ''' Scans the HKLM uninstall entries for a PC-DMIS entry whose derived pcdlrn.exe path equals
     ''' PCDExecutable, and returns that entry's DisplayName. Returns String.Empty when none matches.
-    ''' It also overwrites PCDRegistrySubkey, PCDDisplayName and PCDDisplayVersion for entries it
-    ''' examines, including entries that do not match.
+    ''' It overwrites PCDDisplayName for entries it examines, and PCDRegistrySubkey and
+    ''' PCDDisplayVersion only with those of the entry that matches.
     ''' </summary>
     Private Function GetPCDDisplayNameFromRegistry() As String
         GetPCDDisplayNameFromRegistry = String.Empty
@@ -580,6 +580,8 @@ Public Class PCDInfo
                         If sDisplayName.Contains("PC-DMIS") And Not sDisplayName.Contains("Language") Then
                             PCDDisplayName = String.Empty
                             Dim sPCDLRNExecutable As String = String.Empty
+                            Dim sPCDRegistrySubkey As String = PCDRegistrySubkey
+                            Dim sPCDDisplayVersion As String = PCDDisplayVersion
 
                             Dim objInstallSource As Object = rkPCDMISVersion.GetValue("InstallSource")
                             If objInstallSource IsNot Nothing Then
@@ -587,7 +589,7 @@ Public Class PCDInfo
                                 Dim sArrayString() As String
 
                                 sArrayString = sKey.Split("\"c)
-                                If sArrayString.Length < 7 Then Continue For
+                                If sArrayString.Length < 10 Then Continue For
 
                                 ' InstallSource is split on backslashes. Segment 6 must be
                                 ' "PC-DMIS-Versions", segment 7 is the version with underscores
@@ -599,14 +601,14 @@ Public Class PCDInfo
                                 Select Case sArrayString(6)
                                     Case "PC-DMIS-Versions"
                                         Trace.WriteLine(sArrayString(6))
-                                        PCDRegistrySubkey = sArrayString(7).Replace("_"c, " "c)
+                                        sPCDRegistrySubkey = sArrayString(7).Replace("_"c, " "c)
                                         Dim sRegistrySubkey As String = String.Empty
 
                                         Select Case sArrayString(9)
                                             Case "x86"
-                                                sRegistrySubkey = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\" & PCDRegistrySubkey & "\PLUGINS\" & sArrayString(8) & "\" & "32-bit"
+                                                sRegistrySubkey = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\" & sPCDRegistrySubkey & "\PLUGINS\" & sArrayString(8) & "\" & "32-bit"
                                             Case "x64"
-                                                sRegistrySubkey = "SOFTWARE\WAI\PC-DMIS\" & PCDRegistrySubkey & "\PLUGINS\" & sArrayString(8) & "\" & "64-bit"
+                                                sRegistrySubkey = "SOFTWARE\WAI\PC-DMIS\" & sPCDRegistrySubkey & "\PLUGINS\" & sArrayString(8) & "\" & "64-bit"
                                         End Select
 
 
@@ -625,7 +627,7 @@ Public Class PCDInfo
 
                                         Dim objDisplayVersion As Object = rkPCDMISVersion.GetValue("DisplayVersion")
                                         If objDisplayVersion IsNot Nothing Then
-                                            PCDDisplayVersion = objDisplayVersion.ToString
+                                            sPCDDisplayVersion = objDisplayVersion.ToString
                                         End If
 
                                         objDisplayName = rkPCDMISVersion.GetValue("DisplayName")
@@ -647,7 +649,7 @@ Public Class PCDInfo
                                 End If
                                 Dim objDisplayVersion As Object = rkPCDMISVersion.GetValue("DisplayVersion")
                                 If objDisplayVersion IsNot Nothing Then
-                                    PCDDisplayVersion = objDisplayVersion.ToString
+                                    sPCDDisplayVersion = objDisplayVersion.ToString
                                 End If
 
                                 ' A missing UninstallString makes ToString throw, which ends the
@@ -687,12 +689,13 @@ Public Class PCDInfo
                                 Dim finfo As System.IO.FileInfo
                                 finfo = New System.IO.FileInfo(sPCDLRNExecutable)
                                 If finfo IsNot Nothing AndAlso finfo.Exists Then
-                                    ' String.Equals compares ordinally and is case-sensitive, so
-                                    ' the path built from the uninstall entry must match
-                                    ' PCDExecutable character for character, including case, with
-                                    ' no quotes and no doubled backslashes. The replaces above put
-                                    ' it into that form.
-                                    If String.Equals(sPCDLRNExecutable, PCDExecutable) Then
+                                    ' Windows paths ignore case, so the path built from the
+                                    ' uninstall entry must match PCDExecutable in all but case,
+                                    ' with no quotes and no doubled backslashes. The replaces above
+                                    ' put it into that form.
+                                    If String.Equals(sPCDLRNExecutable, PCDExecutable, StringComparison.OrdinalIgnoreCase) Then
+                                        PCDRegistrySubkey = sPCDRegistrySubkey
+                                        PCDDisplayVersion = sPCDDisplayVersion
                                         GetPCDDisplayNameFromRegistry = PCDDisplayName
                                         Return PCDDisplayName
                                     End If
@@ -775,6 +778,8 @@ Public Class PCDInfo
             Dim sSubKey As String
 
             Dim rkUninstallPCDMISVersion As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(SubkeyName)
+            ' A 32-bit Windows has no Wow6432Node view: nothing to list there.
+            If rkUninstallPCDMISVersion Is Nothing Then Return retval
             sArrayPCDMISVersions = rkUninstallPCDMISVersion.GetSubKeyNames()
 
             For i = 0 To sArrayPCDMISVersions.Length - 1
@@ -796,6 +801,8 @@ Public Class PCDInfo
                         If sDisplayName.Contains("PC-DMIS") And Not sDisplayName.Contains("Language") Then
 
                             Dim sPCDLRNExecutable As String = String.Empty
+                            Dim sPCDDisplayName As String = String.Empty
+                            Dim sPCDDisplayVersion As String = Nothing
                             Dim objInstallSource As Object = rkPCDMISVersion.GetValue("InstallSource")
                             If objInstallSource IsNot Nothing Then
 
@@ -803,19 +810,19 @@ Public Class PCDInfo
                                 Dim sArrayString() As String
 
                                 sArrayString = sKey.Split("\"c)
-                                If sArrayString.Length < 7 Then Continue For
+                                If sArrayString.Length < 10 Then Continue For
 
                                 Select Case sArrayString(6)
                                     Case "PC-DMIS-Versions"
                                         Trace.WriteLine(sArrayString(6))
-                                        PCDRegistrySubkey = sArrayString(7).Replace("_"c, " "c)
+                                        Dim sPCDRegistrySubkey As String = sArrayString(7).Replace("_"c, " "c)
                                         Dim sRegistrySubkey As String = String.Empty
 
                                         Select Case sArrayString(9)
                                             Case "x86"
-                                                sRegistrySubkey = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\" & PCDRegistrySubkey & "\PLUGINS\" & sArrayString(8) & "\" & "32-bit"
+                                                sRegistrySubkey = "SOFTWARE\Wow6432Node\WAI\PC-DMIS\" & sPCDRegistrySubkey & "\PLUGINS\" & sArrayString(8) & "\" & "32-bit"
                                             Case "x64"
-                                                sRegistrySubkey = "SOFTWARE\WAI\PC-DMIS\" & PCDRegistrySubkey & "\PLUGINS\" & sArrayString(8) & "\" & "64-bit"
+                                                sRegistrySubkey = "SOFTWARE\WAI\PC-DMIS\" & sPCDRegistrySubkey & "\PLUGINS\" & sArrayString(8) & "\" & "64-bit"
                                         End Select
 
 
@@ -833,12 +840,12 @@ Public Class PCDInfo
 
                                         Dim objDisplayVersion As Object = rkPCDMISVersion.GetValue("DisplayVersion")
                                         If objDisplayVersion IsNot Nothing Then
-                                            PCDDisplayVersion = objDisplayVersion.ToString
+                                            sPCDDisplayVersion = objDisplayVersion.ToString
                                         End If
 
                                         objDisplayName = rkPCDMISVersion.GetValue("DisplayName")
                                         If objDisplayName IsNot Nothing Then
-                                            PCDDisplayName = objDisplayName.ToString
+                                            sPCDDisplayName = objDisplayName.ToString
                                         End If
 
                                     Case Else
@@ -847,7 +854,7 @@ Public Class PCDInfo
                             Else
                                 Dim sValueNames() As String = rkPCDMISVersion.GetValueNames()
                                 sPCDLRNExecutable = rkPCDMISVersion.GetValue("UninstallString").ToString
-                                PCDDisplayName = objDisplayName.ToString
+                                sPCDDisplayName = objDisplayName.ToString
                                 Dim sArrayUninstall As String() = sPCDLRNExecutable.Split(""""c)
                                 For Each item As String In sArrayUninstall
 
@@ -876,18 +883,14 @@ Public Class PCDInfo
                                 finfo = New System.IO.FileInfo(sPCDLRNExecutable)
                                 If finfo IsNot Nothing AndAlso finfo.Exists Then
 
-                                    ' This instance's own PCDExecutable is overwritten on every
-                                    ' hit, so after a scan it names the last installation found.
-                                    PCDExecutable = sPCDLRNExecutable
-
-                                    ' The clone holds this instance's fields as they are at this
-                                    ' moment. Its folders, version info and search options belong
-                                    ' to this instance and are not derived for the executable just
-                                    ' found. Only PCDExecutable and PCDDisplayName are current for
-                                    ' this entry, and PCDRegistrySubkey and PCDDisplayVersion hold
-                                    ' whatever the scan last wrote.
+                                    ' The clone is described from the executable just found, and
+                                    ' keeps this entry's display name and, from an install source,
+                                    ' its display version.
                                     Dim locPCDInfo As PCDInfo = CType(Clone(), PCDInfo)
-                                    locPCDInfo.PCDDisplayName = PCDDisplayName
+                                    locPCDInfo.PCDExecutable = sPCDLRNExecutable
+                                    locPCDInfo.PCDDisplayVersion = sPCDDisplayVersion
+                                    locPCDInfo.GetAllInfoAboutThisPCDVersion()
+                                    locPCDInfo.PCDDisplayName = sPCDDisplayName
                                     i_PCDVersions.Add(locPCDInfo)
                                     retval.Add(finfo.FullName)
                                     _AllInstalledValidPCDVersions.Add(finfo.FullName)

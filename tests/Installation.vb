@@ -24,6 +24,16 @@ Module Installation
         Return sExe
     End Function
 
+    ''' <summary>An uninstall entry that names sExe through its InstallSource, version folder sVersionFolder, and the plugin's PluginsLocation; returns sExe.</summary>
+    Function ListBySource(ByVal sExe As String, ByVal sVersionFolder As String) As String
+        Dim HKLM As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
+        Dim sKey As String = PCDLRN.Setup.UninstallKey & Guid.NewGuid().ToString("B")
+        PCDLRN.Setup.SetValue(HKLM, sKey, "DisplayName", "PC-DMIS " & sVersionFolder)
+        PCDLRN.Setup.SetValue(HKLM, sKey, "InstallSource", "C:\a\b\c\d\e\PC-DMIS-Versions\" & sVersionFolder & "\Plugin\x64")
+        PCDLRN.Setup.SetValue(HKLM, "SOFTWARE\WAI\PC-DMIS\" & sVersionFolder.Replace("_", " ") & "\PLUGINS\Plugin\64-bit", "PluginsLocation", sExe.Replace("pcdlrn.exe", ""))
+        Return sExe
+    End Function
+
     Sub SetSearchOrder(ByVal sSubkey As String, ByVal Value As Integer)
         PCDLRN.Setup.SetValue(Microsoft.Win32.Registry.CurrentUser, "Software\WAI\PC-DMIS\" & sSubkey & "\Option", "SearchOrder", Value)
     End Sub

@@ -53,19 +53,10 @@ Public Class PCDInfoTests
         Dim sChildKey As String = Guid.NewGuid().ToString("B")
         PCDLRN.Setup.Register(sChild, "PC-DMIS 2012 MR1", sChildKey)
         PCDLRN.Setup.SetValue(HKLM, PCDLRN.Setup.UninstallKey & sChildKey, "ParentKeyName", "PC-DMIS")
-        ' An entry with an InstallSource names its folder through the plugin's PluginsLocation.
-        Dim sByInstallSource As String = MakeExecutable("2011.2.0.0")
-        Dim sKey As String = PCDLRN.Setup.UninstallKey & Guid.NewGuid().ToString("B")
-        PCDLRN.Setup.SetValue(HKLM, sKey, "DisplayName", "PC-DMIS 2011 MR2")
-        PCDLRN.Setup.SetValue(HKLM, sKey, "InstallSource", "C:\a\b\c\d\e\PC-DMIS-Versions\2011_MR2\Plugin\x64")
-        PCDLRN.Setup.SetValue(HKLM, "SOFTWARE\WAI\PC-DMIS\2011 MR2\PLUGINS\Plugin\64-bit", "PluginsLocation", sByInstallSource.Replace("pcdlrn.exe", ""))
+        Dim sByInstallSource As String = ListBySource(MakeExecutable("2011.2.0.0"), "2011_MR2")
 
         Dim Found As List(Of String) = Nothing
-        Try
-            Assert.Empty(Boxes(Sub() Found = New PCDInfo(New ObjectModel.ObservableCollection(Of PCDInfo)).AllInstalledValidPCDVersions()))
-        Finally
-            HKLM.DeleteSubKeyTree(sKey)
-        End Try
+        Assert.Empty(Boxes(Sub() Found = New PCDInfo(New ObjectModel.ObservableCollection(Of PCDInfo)).AllInstalledValidPCDVersions()))
         Assert.Contains(FullName(sByUninstallString), Found)
         Assert.Contains(FullName(sByInstallSource), Found)
         Assert.DoesNotContain(FullName(sLanguage), Found)
@@ -81,6 +72,19 @@ Public Class PCDInfoTests
         Dim Found As PCDInfo = Assert.Single(Versions, Function(v) v.PCDExecutable = sExe)
         Assert.NotSame(Scan, Found)
         Assert.Equal("PC-DMIS 2012 MR1", Found.PCDDisplayName)
+        ' Each clone is described from its own executable, and the scanning instance keeps its own.
+        Assert.Equal("2012MR1_Build512", Found.PCDVersionString)
+        Assert.Equal(LocalAppData & "\WAI\PC-DMIS\2012 MR1", Found.PCDUserFilesFolder)
+        Assert.Null(Scan.PCDExecutable)
+    End Sub
+
+    <Fact>
+    Public Sub Job1_OtherVersionsEntriesLeaveThisOnesSubkeyAndDisplayVersion()
+        ListBySource(Install("2011.2.0.0"), "2011_MR2")
+        ' This executable has no entry, so the scan passes over every other one.
+        Dim Info As New PCDInfo(MakeExecutable("2012.1.0.512"))
+        Assert.Equal("2012 MR1", Info.PCDRegistrySubkey)
+        Assert.Null(Info.PCDDisplayVersion)
     End Sub
 
     <Fact>
@@ -157,7 +161,7 @@ Public Class PCDInfoTests
         ' 63 has six digits, too few for the seven options that are always read.
         SetSearchOrder("2013 MR1", 63)
         Dim Info As PCDInfo = Nothing
-        Assert.Single(Boxes(Sub() Info = New PCDInfo(Install("2013.1.0.0"))))
+        Assert.Single(Boxes(Sub() Info = New PCDInfo(MakeExecutable("2013.1.0.0"))))
         Assert.Null(Info.PCDSearchOptions)
     End Sub
 End Class
