@@ -35,6 +35,15 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
+    Public Sub Job1_OtherVersionsEntriesLeaveThisOnesSubkeyAndDisplayVersion()
+        ListBySource(Install("2011.2.0.0"), "2011_MR2")
+        ' This executable has no entry, so the scan passes over every other one.
+        Dim Info As New PCDInfo(MakeExecutable("2012.1.0.512"))
+        Assert.Equal("2012 MR1", Info.PCDRegistrySubkey)
+        Assert.Null(Info.PCDDisplayVersion)
+    End Sub
+
+    <Fact>
     Public Sub Job2_DescribesTheDefaultInstallation()
         Dim sExe As String = Install("2012.1.0.512", "PC-DMIS 2012 MR1")
         Dim Info As PCDInfo = Nothing
@@ -76,15 +85,6 @@ Public Class PCDInfoTests
         Assert.Equal("2012MR1_Build512", Found.PCDVersionString)
         Assert.Equal(LocalAppData & "\WAI\PC-DMIS\2012 MR1", Found.PCDUserFilesFolder)
         Assert.Null(Scan.PCDExecutable)
-    End Sub
-
-    <Fact>
-    Public Sub Job1_OtherVersionsEntriesLeaveThisOnesSubkeyAndDisplayVersion()
-        ListBySource(Install("2011.2.0.0"), "2011_MR2")
-        ' This executable has no entry, so the scan passes over every other one.
-        Dim Info As New PCDInfo(MakeExecutable("2012.1.0.512"))
-        Assert.Equal("2012 MR1", Info.PCDRegistrySubkey)
-        Assert.Null(Info.PCDDisplayVersion)
     End Sub
 
     <Fact>

@@ -35,7 +35,6 @@ Public Module Setup
         SetValue(HKLM, sEntry, "DisplayName", sDisplayName)
         SetValue(HKLM, sEntry, "DisplayVersion", Diagnostics.FileVersionInfo.GetVersionInfo(sExecutable).FileVersion)
         SetValue(HKLM, sEntry, "UninstallString", """" & sFolder & "setup.exe"" /x")
-        HKLM.CreateSubKey("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall").Close()
     End Sub
 
     ''' <summary>Each key is closed after writing, so that a key opened under another spelling sees the value.</summary>
