@@ -287,8 +287,7 @@ Public Class PCDInfo
                     sPCDExecutableFromRegistry = rkLocalServer32.GetValue("").ToString
                     ' Quotes around the LocalServer32 path are removed so that FileInfo and the
                     ' later String.Equals see a bare path.
-                    Dim sPCDexecutablePathedQuoted As String = sPCDExecutableFromRegistry.Replace("""", "")
-                    sPCDExecutableFromRegistry = sPCDexecutablePathedQuoted
+                    sPCDExecutableFromRegistry = sPCDExecutableFromRegistry.Replace("""", "")
                 End If
                 Trace.WriteLine("GetPCDExecutableFromRegistry - " & sPCDExecutableFromRegistry)
             End If 'CLSID
@@ -441,7 +440,7 @@ Public Class PCDInfo
                     Select Case FolderType
                         ' For older versions, the customize folder is a subfolder of the install
                         ' folder named after the current Windows user.
-                        Case PCDInfo.EnumFolder.CUSTOMIZEFOLDER : Dim UserName As String = Environment.UserName : GetTheFolderName = finfo.DirectoryName & "\" & UserName
+                        Case PCDInfo.EnumFolder.CUSTOMIZEFOLDER : GetTheFolderName = finfo.DirectoryName & "\" & Environment.UserName
                         Case PCDInfo.EnumFolder.SETUPFILESFOLDER, PCDInfo.EnumFolder.DEFAULTFOLDERPROBESALIGNMENTPP : GetTheFolderName = finfo.DirectoryName
                     End Select
                 End If
@@ -569,10 +568,6 @@ Public Class PCDInfo
                 Dim rkPCDMISVersion As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(sSubKeyName & "\" & sSubKey)
                 Dim objParentKeyName As Object = rkPCDMISVersion.GetValue("ParentKeyName")
                 If objParentKeyName Is Nothing Then
-                    Dim sKeyName As String = rkPCDMISVersion.Name
-                    Dim sArrayKeyName() As String = sKeyName.Split("\")
-                    sKeyName = sArrayKeyName(sArrayKeyName.Length - 1)
-
                     Dim objDisplayName As Object = rkPCDMISVersion.GetValue("DisplayName")
                     If objDisplayName IsNot Nothing Then
                         Dim sDisplayName As String = CType(objDisplayName, String)
@@ -640,8 +635,6 @@ Public Class PCDInfo
                                         Continue For
                                 End Select
                             Else
-                                Dim sValueNames() As String = rkPCDMISVersion.GetValueNames()
-
                                 'Try to find the Installed Executable inside the Uninstall String because on some Computers PC-DMIS (Client Installations) this information is not available inside the Install Source Key.
                                 objDisplayName = rkPCDMISVersion.GetValue("DisplayName")
                                 If objDisplayName IsNot Nothing Then
@@ -696,7 +689,6 @@ Public Class PCDInfo
                                     If String.Equals(sPCDLRNExecutable, PCDExecutable, StringComparison.OrdinalIgnoreCase) Then
                                         PCDRegistrySubkey = sPCDRegistrySubkey
                                         PCDDisplayVersion = sPCDDisplayVersion
-                                        GetPCDDisplayNameFromRegistry = PCDDisplayName
                                         Return PCDDisplayName
                                     End If
                                 End If
@@ -734,8 +726,8 @@ Public Class PCDInfo
 
         Try
 
-            Dim s1 As List(Of String) = Get_AllInstalledValidPCDVersions_FromSukKeyName("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
-            Dim s2 As List(Of String) = Get_AllInstalledValidPCDVersions_FromSukKeyName("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall")
+            Get_AllInstalledValidPCDVersions_FromSukKeyName("SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall")
+            Get_AllInstalledValidPCDVersions_FromSukKeyName("SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall")
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "PCDInfo - AllInstalledValidPCDVersions", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -788,12 +780,6 @@ Public Class PCDInfo
                 Dim rkPCDMISVersion As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(SubkeyName & "\" & sSubKey)
                 Dim objParentKeyName As Object = rkPCDMISVersion.GetValue("ParentKeyName")
                 If objParentKeyName Is Nothing Then
-
-
-                    Dim sKeyName As String = rkPCDMISVersion.Name
-                    Dim sArrayKeyName() As String = sKeyName.Split("\")
-                    sKeyName = sArrayKeyName(sArrayKeyName.Length - 1)
-
                     Dim objDisplayName As Object = rkPCDMISVersion.GetValue("DisplayName")
                     If objDisplayName IsNot Nothing Then
 
@@ -852,7 +838,6 @@ Public Class PCDInfo
                                         Continue For
                                 End Select
                             Else
-                                Dim sValueNames() As String = rkPCDMISVersion.GetValueNames()
                                 sPCDLRNExecutable = rkPCDMISVersion.GetValue("UninstallString").ToString
                                 sPCDDisplayName = objDisplayName.ToString
                                 Dim sArrayUninstall As String() = sPCDLRNExecutable.Split(""""c)
@@ -901,8 +886,7 @@ Public Class PCDInfo
                 End If 'objParentKeyName Is Nothing
             Next 'For i = 0 To sArrayPCDMISVersions.Length - 1
 
-            Get_AllInstalledValidPCDVersions_FromSukKeyName = retval
-            Return Get_AllInstalledValidPCDVersions_FromSukKeyName
+            Return retval
         Catch ex As Exception
             MessageBox.Show(ex.Message, "PCDInfo - Get_AllInstalledValidPCDVersions_FromSukKeyName()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
@@ -930,27 +914,24 @@ Public Class PCDInfo
                         Continue For
                     End If
 
-                    objParentKeyName = rkPCDMISVersion.GetValue("LocalServer32")
-                    Dim sPCDLRNExecutable() As String = rkPCDMISVersion.GetValueNames()
                     Dim rkLocServer32 As Microsoft.Win32.RegistryKey = rkPCDMISVersion.OpenSubKey("LocalServer32")
                     If rkLocServer32 IsNot Nothing Then
-                        Dim sPCDLRNExecutable2 As String = rkLocServer32.GetValue("").ToString()
-                        If sPCDLRNExecutable2.Contains("pcdlrn.exe") Then
+                        Dim sPCDLRNExecutable As String = rkLocServer32.GetValue("").ToString()
+                        If sPCDLRNExecutable.Contains("pcdlrn.exe") Then
                             Dim finfo As System.IO.FileInfo
-                            finfo = New System.IO.FileInfo(sPCDLRNExecutable2)
+                            finfo = New System.IO.FileInfo(sPCDLRNExecutable)
                             If finfo IsNot Nothing Then
                                 If finfo.Exists Then
                                     retval.Add(finfo.FullName)
                                     _AllInstalledValidPCDVersions.Add(finfo.FullName)
                                 End If
                             End If 'finfo IsNot Nothing
-                        End If ' InStr(sPCDLRNExecutable2, "pcdlrn.exe") > 0 Then
+                        End If ' InStr(sPCDLRNExecutable, "pcdlrn.exe") > 0 Then
                     End If
                 End If
             Next
 
-            Get_AllInstalledValidPCDVersions_FromSukKeyName_new = retval
-            Return Get_AllInstalledValidPCDVersions_FromSukKeyName_new
+            Return retval
         Catch ex As Exception
             MessageBox.Show(ex.Message, "PCDInfo - Get_AllInstalledValidPCDVersions_FromSukKeyName_new()", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         Finally
