@@ -907,10 +907,10 @@ Public Class PCDInfo
                 Dim sSubKey As String = sArrayPCDMISVersions(i)
                 '{76E7000-xxxx-1004-xxxx-xxxxxxxxxx}
                 Dim rkPCDMISVersion As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(SubkeyName & "\" & sSubKey)
-                Dim objParentKeyName As Object = rkPCDMISVersion.GetValue("")
-                If objParentKeyName IsNot Nothing Then
+                Dim objDefaultValue As Object = rkPCDMISVersion.GetValue("")
+                If objDefaultValue IsNot Nothing Then
 
-                    If Not objParentKeyName.Equals("PCDLRN.Application") Then
+                    If Not objDefaultValue.Equals("PCDLRN.Application") Then
                         Continue For
                     End If
 
