@@ -5,7 +5,7 @@ Public Class PCDInfoTests
     Private ReadOnly CommonDocuments As String = Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)
 
     <Fact>
-    Public Sub Job1_DescribesOneInstallationFromItsExecutable()
+    Public Sub DescribesOneInstallationFromItsExecutable()
         Dim sExe As String = Install("2012.1.0.512", "PC-DMIS 2012 MR1")
         Dim Info As PCDInfo = Nothing
         Assert.Empty(Boxes(Sub() Info = New PCDInfo(sExe)))
@@ -35,7 +35,7 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
-    Public Sub Job1_OtherVersionsEntriesLeaveThisOnesSubkeyAndDisplayVersion()
+    Public Sub OtherVersionsEntriesLeaveThisOnesSubkeyAndDisplayVersion()
         ListBySource(Install("2011.2.0.0"), "2011_MR2")
         ' This executable has no entry, so the scan passes over every other one.
         Dim Info As New PCDInfo(MakeExecutable("2012.1.0.512"))
@@ -44,7 +44,7 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
-    Public Sub Job2_DescribesTheDefaultInstallation()
+    Public Sub DescribesTheDefaultInstallation()
         Dim sExe As String = Install("2012.1.0.512", "PC-DMIS 2012 MR1")
         Dim Info As PCDInfo = Nothing
         Assert.Empty(Boxes(Sub() Info = New PCDInfo()))
@@ -54,7 +54,7 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
-    Public Sub Job3_ListsTheInstalledVersions()
+    Public Sub ListsTheInstalledVersions()
         Dim HKLM As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine
         Dim sByUninstallString As String = Install("2012.1.0.512")
         Dim sLanguage As String = Install("2012.1.0.512", "PC-DMIS 2012 MR1 Language")
@@ -73,7 +73,7 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
-    Public Sub Job4_FillsTheCallersCollection()
+    Public Sub FillsTheCallersCollection()
         Dim sExe As String = Install("2012.1.0.512", "PC-DMIS 2012 MR1")
         Dim Versions As New ObjectModel.ObservableCollection(Of PCDInfo)
         Dim Scan As New PCDInfo(Versions)
@@ -88,7 +88,7 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
-    Public Sub Job5_KeepsTheVersionsWithToolkitSupport()
+    Public Sub KeepsTheVersionsWithToolkitSupport()
         Dim Paths As List(Of String) = {"2009.0.0.0", "2010.2.0.0", "2010.3.0.0", "2011.0.0.0"}.Select(AddressOf MakeExecutable).ToList()
         Dim Bar As New ProgressBar With {.Parent = New Panel()}
         Dim Label As New ToolStripStatusLabel("Ready")
@@ -100,7 +100,7 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
-    Public Sub Job6_CustomizeFolderAndFileVersion()
+    Public Sub CustomizeFolderAndFileVersion()
         Dim sExe As String = Install("2012.1.0.512")
         Dim Info As New PCDInfo(sExe)
         Assert.Equal(LocalAppData & "\WAI\PC-DMIS\2012 MR1", Info.GetTheFolderNameWithTheCustomizeFiles(sExe))
@@ -108,7 +108,7 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
-    Public Sub Job7_AlignmentFolderFollowsTheSearchOrder()
+    Public Sub AlignmentFolderFollowsTheSearchOrder()
         Dim PP As New PCDLRN.PartProgram With {.Path = "\parts"}
         Dim Info As New PCDInfo(Install("2012.1.0.512"))
         Assert.Equal(Info.PCDDocumentFilesFolder, Info.GetTheAlignmentFolderName(PP))
@@ -118,7 +118,7 @@ Public Class PCDInfoTests
     End Sub
 
     <Fact>
-    Public Sub Job8_AMissingExecutableIsShownAndLeavesTheInfoUnset()
+    Public Sub AMissingExecutableIsShownAndLeavesTheInfoUnset()
         Dim Info As PCDInfo = Nothing
         Assert.Single(Boxes(Sub() Info = New PCDInfo("\nowhere\pcdlrn.exe")))
         Assert.Null(Info.PCDInstallFolder)
