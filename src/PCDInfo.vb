@@ -577,6 +577,10 @@ Public Class PCDInfo
                             Dim sPCDLRNExecutable As String = String.Empty
                             Dim sPCDRegistrySubkey As String = PCDRegistrySubkey
                             Dim sPCDDisplayVersion As String = PCDDisplayVersion
+                            Dim objDisplayVersion As Object = rkPCDMISVersion.GetValue("DisplayVersion")
+                            If objDisplayVersion IsNot Nothing Then
+                                sPCDDisplayVersion = objDisplayVersion.ToString
+                            End If
 
                             Dim objInstallSource As Object = rkPCDMISVersion.GetValue("InstallSource")
                             If objInstallSource IsNot Nothing Then
@@ -620,11 +624,6 @@ Public Class PCDInfo
                                             End If
                                         End If
 
-                                        Dim objDisplayVersion As Object = rkPCDMISVersion.GetValue("DisplayVersion")
-                                        If objDisplayVersion IsNot Nothing Then
-                                            sPCDDisplayVersion = objDisplayVersion.ToString
-                                        End If
-
                                         objDisplayName = rkPCDMISVersion.GetValue("DisplayName")
                                         If objDisplayName IsNot Nothing Then
                                             PCDDisplayName = objDisplayName.ToString
@@ -639,10 +638,6 @@ Public Class PCDInfo
                                 objDisplayName = rkPCDMISVersion.GetValue("DisplayName")
                                 If objDisplayName IsNot Nothing Then
                                     PCDDisplayName = objDisplayName.ToString
-                                End If
-                                Dim objDisplayVersion As Object = rkPCDMISVersion.GetValue("DisplayVersion")
-                                If objDisplayVersion IsNot Nothing Then
-                                    sPCDDisplayVersion = objDisplayVersion.ToString
                                 End If
 
                                 ' A missing UninstallString makes ToString throw, which ends the
