@@ -782,7 +782,6 @@ Public Class PCDInfo
                         If sDisplayName.Contains("PC-DMIS") And Not sDisplayName.Contains("Language") Then
 
                             Dim sPCDLRNExecutable As String = String.Empty
-                            Dim sPCDDisplayName As String = String.Empty
                             Dim sPCDDisplayVersion As String = Nothing
                             Dim objInstallSource As Object = rkPCDMISVersion.GetValue("InstallSource")
                             If objInstallSource IsNot Nothing Then
@@ -824,17 +823,11 @@ Public Class PCDInfo
                                             sPCDDisplayVersion = objDisplayVersion.ToString
                                         End If
 
-                                        objDisplayName = rkPCDMISVersion.GetValue("DisplayName")
-                                        If objDisplayName IsNot Nothing Then
-                                            sPCDDisplayName = objDisplayName.ToString
-                                        End If
-
                                     Case Else
                                         Continue For
                                 End Select
                             Else
                                 sPCDLRNExecutable = rkPCDMISVersion.GetValue("UninstallString").ToString
-                                sPCDDisplayName = objDisplayName.ToString
                                 Dim sArrayUninstall As String() = sPCDLRNExecutable.Split(""""c)
                                 For Each item As String In sArrayUninstall
 
@@ -870,7 +863,7 @@ Public Class PCDInfo
                                     locPCDInfo.PCDExecutable = sPCDLRNExecutable
                                     locPCDInfo.PCDDisplayVersion = sPCDDisplayVersion
                                     locPCDInfo.GetAllInfoAboutThisPCDVersion()
-                                    locPCDInfo.PCDDisplayName = sPCDDisplayName
+                                    locPCDInfo.PCDDisplayName = sDisplayName
                                     i_PCDVersions.Add(locPCDInfo)
                                     retval.Add(finfo.FullName)
                                     _AllInstalledValidPCDVersions.Add(finfo.FullName)
